@@ -34,7 +34,9 @@ Public Class Form1
 
             Dim i As Integer
             txtKList.Text = ""
-            DataGridView1.DataSource = BindingSource1
+            ' Mono's grid takes up new rows and columns only when bound anew, after BindingSource1
+            ' holds the result.
+            DataGridView1.DataSource = Nothing
 
             If chkKey.Checked Then
                 SAdapter.MissingSchemaAction = MissingSchemaAction.AddWithKey
@@ -57,6 +59,7 @@ Public Class Form1
             End Try
 
             BindingSource1.DataSource = SDtable
+            DataGridView1.DataSource = BindingSource1
 
             DataGridView1.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCellsExceptHeader)
 
