@@ -65,7 +65,7 @@ Public Module TdsServer
                 End Select
                 Send(stream, reply.ToArray())
             Loop
-        Catch ex As IOException
+        Catch ex As Exception ' the client went away, or sent what this stand-in does not read
         Finally
             client.Close()
             If db IsNot Nothing Then db.Close()
