@@ -56,7 +56,8 @@ Public Class JobTests
         Exec(form, "SELECT * FROM table1")
         Dim grid As DataGridView = form.Controls("DataGridView1")
         grid.Rows(0).Cells(1).Value = "xyz"
-        ' Mono's grid fails on rows added or deleted by hand, so these go through its binding.
+        ' Mono's grid fails at adding rows by hand and its Rows.RemoveAt keeps the data row, so
+        ' these go through the grid's binding, as its own add and delete do.
         Dim binding As BindingSource = grid.DataSource
         binding.RemoveAt(1)
         Dim added As DataRowView = binding.AddNew()
