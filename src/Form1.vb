@@ -10,8 +10,19 @@ Public Class Form1
         Dim mCon As String
 
         mCon = txtConString.Text + ""
-        SqlCon.ConnectionString = mCon
-        SqlCon.Open()
+        Try
+            SqlCon.ConnectionString = mCon
+            SqlCon.Open()
+        Catch ex As ArgumentException
+            txtList.Text = ex.Message
+            Exit Sub
+        Catch ex As InvalidOperationException
+            txtList.Text = ex.Message
+            Exit Sub
+        Catch ex As SqlException
+            txtList.Text = ex.Message
+            Exit Sub
+        End Try
 
         txtList.Text = "接続しました" & vbCrLf
         ' The connection string can change only while closed, so Connect stays disabled until
@@ -47,9 +58,8 @@ Public Class Form1
             ' SelectCommand.
             SC = New SqlCommandBuilder(SAdapter)
 
-            ' Clear removes rows only, so columns from an earlier query stay and Fill adds any new
-            ' ones.
-            SDtable.Clear()
+            ' A new table, so no columns or key of an earlier query stay; Fill adds this one's.
+            SDtable = New DataTable
 
             Try
                 SAdapter.Fill(SDtable)
@@ -90,9 +100,15 @@ Public Class Form1
     End Sub
     Private Sub btnUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUpdate.Click
         Try
+            ' Ends the edit the grid leaves open on the row last typed in, so Update sees it.
+            BindingSource1.EndEdit()
             SAdapter.Update(SDtable)
             txtList.Text = "更新しました" & vbCrLf
         Catch ex As SqlException
+            txtList.Text = ex.Message
+        Catch ex As InvalidOperationException
+            txtList.Text = ex.Message
+        Catch ex As DataException
             txtList.Text = ex.Message
         End Try
 

@@ -24,6 +24,15 @@ Public Class JobTests
         Dim form As Form1 = Connect("connect")
         Assert.Equal("接続しました" & vbCrLf, form.Controls("txtList").Text)
         Assert.Equal({False, True, True, True}, Enabled(form))
+        ' No server on the port, a misspelt keyword, no string: the error shows, Connect stays enabled.
+        For Each conString As String In {"Server=localhost,1;Connect Timeout=1", "Sever=localhost", ""}
+            form = New Form1
+            form.Show()
+            form.Controls("txtConString").Text = conString
+            Click(form, "btnConnect")
+            Assert.NotEqual("", form.Controls("txtList").Text)
+            Assert.Equal({True, False, False, False}, Enabled(form))
+        Next
     End Sub
 
     <Fact>
@@ -42,6 +51,11 @@ Public Class JobTests
         Assert.Equal("結果を取得しました" & vbCrLf, form.Controls("txtList").Text)
         Assert.Equal({"1 abc", "2 def"}, Rows(form))
         Assert.Equal("id" & vbCrLf, form.Controls("txtKList").Text)
+        ' A table without a key after one with it: the result has only its own columns.
+        Exec(form, "CREATE TABLE nokey (name nvarchar(50))")
+        Exec(form, "INSERT INTO nokey (name) VALUES ('ghi')")
+        Exec(form, "SELECT * FROM nokey")
+        Assert.Equal(1, CType(form.Controls("DataGridView1"), DataGridView).ColumnCount)
         CType(form.Controls("chkKey"), CheckBox).Checked = False
         Exec(form, "SELECT * FROM table1")
         Assert.Equal("", form.Controls("txtKList").Text)
@@ -55,7 +69,6 @@ Public Class JobTests
         CreateTable(form)
         Exec(form, "SELECT * FROM table1")
         Dim grid As DataGridView = form.Controls("DataGridView1")
-        grid.Rows(0).Cells(1).Value = "xyz"
         ' Mono's grid fails at adding rows by hand and its Rows.RemoveAt keeps the data row, so
         ' these go through the grid's binding, as its own add and delete do.
         Dim binding As BindingSource = grid.DataSource
@@ -64,10 +77,26 @@ Public Class JobTests
         added("id") = 3
         added("name") = "ghi"
         added.EndEdit()
+        ' A cell typed in, as the grid leaves it when 更新 is clicked: its row's edit still open.
+        Dim first As DataRowView = binding(0)
+        first.BeginEdit()
+        first("name") = "xyz"
         Click(form, "btnUpdate")
         Assert.Equal("更新しました" & vbCrLf, form.Controls("txtList").Text)
         Exec(form, "SELECT * FROM table1")
         Assert.Equal({"1 xyz", "3 ghi"}, Rows(form))
+        ' Without key columns the builder cannot make the UPDATE: its error shows.
+        Exec(form, "SELECT name FROM table1")
+        grid.Rows(0).Cells(0).Value = "abc"
+        Click(form, "btnUpdate")
+        Assert.Contains("key", form.Controls("txtList").Text)
+        ' An id that is there already: the table's error shows.
+        Exec(form, "SELECT * FROM table1")
+        first = CType(grid.DataSource, BindingSource)(0)
+        first.BeginEdit()
+        first("id") = 3
+        Click(form, "btnUpdate")
+        Assert.Contains("unique", form.Controls("txtList").Text)
     End Sub
 
     <Fact>
