@@ -92,7 +92,7 @@ Public Class JobTests
         Assert.Contains("key", form.Controls("txtList").Text)
         ' An id that is there already: the table's error shows.
         Exec(form, "SELECT * FROM table1")
-        first = CType(grid.DataSource, BindingSource)(0)
+        first = binding(0)
         first.BeginEdit()
         first("id") = 3
         Click(form, "btnUpdate")
