@@ -7,11 +7,8 @@ Public Class Form1
     Dim SDtable As New DataTable
 
     Private Sub btnConnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnConnect.Click
-        Dim mCon As String
-
-        mCon = txtConString.Text + ""
         Try
-            SqlCon.ConnectionString = mCon
+            SqlCon.ConnectionString = txtConString.Text
             SqlCon.Open()
         Catch ex As ArgumentException
             txtList.Text = ex.Message
