@@ -1,4 +1,4 @@
-' One test a job of Form1 (../shared/JOBS.md), driven as a user does, against the SQL Server stand-in.
+' One test for each job of Form1, driven as a user does, against the SQL Server stand-in.
 Public Class JobTests
 
     Shared ReadOnly Port As Integer = SqlServerStandIn.TdsServer.Start(0, Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName)
